@@ -8,7 +8,8 @@ Imports Newtonsoft.Json
 ''' the database, an access token, the shipment, then the PDF label.
 ''' </summary>
 Public Class enovo
-    Private Const sEnderecoBase As String = "https://api.tct-transportes.com"
+    Private Const sEnderecoTransportadora As String = "https://api.tct-transportes.com"
+    Private sEnderecoBase As String = sEnderecoTransportadora
 
     Private Token As Token_Response
     Private iClient_id As Integer = 0
@@ -154,6 +155,10 @@ Public Class enovo
         sTmpFolder = ini.Ler("Enova", "Pasta")
         sPrinterName = ini.Ler("Enova", "Impressora")
 
+        ' The API's address; without the Endereco entry the carrier's own.
+        sEnderecoBase = ini.Ler("Enova", "Endereco")
+        If sEnderecoBase = "" Then sEnderecoBase = sEnderecoTransportadora
+
         cConnectionString = ini.Get_ConnectionString("Ligação")
 
         Return True
@@ -232,9 +237,8 @@ Public Class enovo
                 Dim lerTexto As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
                 Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(lerTexto)
                 MsgBox(erro.message.recipient_country(0), MsgBoxStyle.Critical)
-                ' The error body is also parsed as a shipment reply; with no tracking_code in it,
-                ' Etiqueta_Obter skips the label.
-                Return JsonConvert.DeserializeObject(Of Carga_Resposta)(lerTexto)
+                ' A reply with no tracking_code, so Etiqueta_Obter skips the label.
+                Return New Carga_Resposta With {.[error] = erro.[error]}
         End Select
     End Function
 

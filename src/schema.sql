@@ -1,6 +1,6 @@
 -- The order tables that enovo.LerDoc reads: one header row per label, its lines by header Id.
 CREATE TABLE IF NOT EXISTS isi_GA_EnovaCab (
-    Id INT PRIMARY KEY,
+    Id INT AUTO_INCREMENT PRIMARY KEY,
     UserId VARCHAR(50),
     Nome VARCHAR(255),
     Morada VARCHAR(255),
