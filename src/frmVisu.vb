@@ -26,9 +26,10 @@ Public Class frmVisu
         Try
             ' This uses a separate control, so the EndPrint handler does not run and the form
             ' stays open.
-            Dim pdfView2 As PdfViewerControl = New PdfViewerControl()
-            pdfView2.Load(sFile)
-            pdfView2.Print(sPrinterName)
+            Using pdfView2 As PdfViewerControl = New PdfViewerControl()
+                pdfView2.Load(sFile)
+                pdfView2.Print(sPrinterName)
+            End Using
 
             MsgBox("Pode fechar")
         Catch ex As Exception
