@@ -31,6 +31,10 @@ Public Class enovo
 
     Private cConnectionString As String = String.Empty
 
+    ' Error replies differ in shape (message as text, a page that is not JSON); what doesn't fit
+    ' Error_Response is left out instead of throwing.
+    Private Shared ReadOnly oLerErro As New JsonSerializerSettings With {.Error = Sub(s, e) e.ErrorContext.Handled = True}
+
     Private dt_cab As DataTable
     Private dt_Lin As DataTable
 
@@ -124,8 +128,9 @@ Public Class enovo
                 ' A VB string comparison treats Nothing as "", so a missing tracking code skips
                 ' the label download.
                 If respCarga.tracking_code > "" Then
-                    Etiqueta_Get(respCarga.tracking_code)
+                    Return Etiqueta_Get(respCarga.tracking_code)
                 End If
+                Return False
             Else
                 Return False
             End If
@@ -178,19 +183,21 @@ Public Class enovo
         ask.username = sUser
         ask.password = sPassword
 
-        Dim bytes As Byte() = New System.Text.ASCIIEncoding().GetBytes(JsonConvert.SerializeObject(ask))
+        Dim bytes As Byte() = New System.Text.UTF8Encoding().GetBytes(JsonConvert.SerializeObject(ask))
         requestToken.ContentLength = bytes.Length
-        Dim stream As Stream = requestToken.GetRequestStream()
-        stream.Write(bytes, 0, bytes.Length)
-        stream.Close()
-
         Dim responseToken As HttpWebResponse
         Try
+            Dim stream As Stream = requestToken.GetRequestStream()
+            stream.Write(bytes, 0, bytes.Length)
+            stream.Close()
+
             ' GetResponse throws WebException on error statuses; taking ex.Response keeps the
             ' status code and error body readable below.
             responseToken = requestToken.GetResponse()
         Catch ex As WebException
             responseToken = ex.Response
+            ' No reply at all (the API unreachable, a timeout): no token.
+            If responseToken Is Nothing Then Return False
         End Try
 
         Select Case responseToken.StatusCode
@@ -202,7 +209,7 @@ Public Class enovo
                 Return True
             Case Else
                 Dim responseContentToken As String = New StreamReader(responseToken.GetResponseStream()).ReadToEnd()
-                Dim errToken As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(responseContentToken)
+                Dim errToken As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(responseContentToken, oLerErro)
                 Return False
         End Select
     End Function
@@ -217,17 +224,18 @@ Public Class enovo
 
         Dim esteObjecto As Carga = GetCarga()
 
-        Dim bytes As Byte() = New System.Text.ASCIIEncoding().GetBytes(JsonConvert.SerializeObject(esteObjecto))
+        Dim bytes As Byte() = New System.Text.UTF8Encoding().GetBytes(JsonConvert.SerializeObject(esteObjecto))
         request.ContentLength = bytes.Length
-        Dim stream As Stream = request.GetRequestStream()
-        stream.Write(bytes, 0, bytes.Length)
-        stream.Close()
-
         Dim response As HttpWebResponse
         Try
+            Dim stream As Stream = request.GetRequestStream()
+            stream.Write(bytes, 0, bytes.Length)
+            stream.Close()
+
             response = request.GetResponse()
         Catch ex As WebException
             response = ex.Response
+            If response Is Nothing Then Return New Carga_Resposta
         End Try
 
         Select Case response.StatusCode
@@ -235,10 +243,11 @@ Public Class enovo
                 Return JsonConvert.DeserializeObject(Of Carga_Resposta)(New StreamReader(response.GetResponseStream()).ReadToEnd())
             Case Else
                 Dim lerTexto As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
-                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(lerTexto)
-                MsgBox(erro.message.recipient_country(0), MsgBoxStyle.Critical)
+                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(lerTexto, oLerErro)
+                ' Only a refused recipient country is shown; any other refusal just prints no label.
+                If erro?.message?.recipient_country IsNot Nothing Then MsgBox(erro.message.recipient_country(0), MsgBoxStyle.Critical)
                 ' A reply with no tracking_code, so Etiqueta_Obter skips the label.
-                Return New Carga_Resposta With {.[error] = erro.[error]}
+                Return New Carga_Resposta With {.[error] = erro?.[error]}
         End Select
     End Function
 
@@ -294,8 +303,8 @@ Public Class enovo
             Next
 
 
-            ' Blank or whitespace-only addresses fall back to the fixed dispatch address.
-            If Trim(dt_cab.Rows(0)("email")) = "" Then
+            ' Null, blank or whitespace-only addresses fall back to the fixed dispatch address.
+            If Trim(dt_cab.Rows(0)("email").ToString()) = "" Then
                 .email = "expedicao@empresa.example"
             Else
                 .email = dt_cab.Rows(0)("email")
@@ -317,6 +326,7 @@ Public Class enovo
             response = request.GetResponse()
         Catch ex As WebException
             response = ex.Response
+            If response Is Nothing Then Return False
         End Try
 
         Select Case response.StatusCode
@@ -345,7 +355,7 @@ Public Class enovo
                 Return True
             Case Else
                 Dim lerTexto As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
-                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(lerTexto)
+                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(lerTexto, oLerErro)
                 Return False
         End Select
     End Function

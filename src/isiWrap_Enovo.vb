@@ -23,8 +23,8 @@ Public Class isiWrap_Enovo
     ''' COM entry point. The INI path is set again on every call before the label run.
     ''' </summary>
     Public Function ImprimeEtiqueta(ByVal sCodigo As String, ByVal sFicheiroIni As String) As Boolean
-        ' Shows both arguments and waits for the user before anything else runs.
-        MsgBox("Scodigo = " & sCodigo & vbCrLf & " Ini =" & sFicheiroIni)
+        ' Writes both arguments to the debug output; nothing waits for a user.
+        Diagnostics.Debug.Print("Scodigo = " & sCodigo & vbCrLf & " Ini =" & sFicheiroIni)
         oEtiq.FicheiroIni = sFicheiroIni
         Return oEtiq.Etiqueta_Obter(sCodigo)
 

@@ -76,6 +76,11 @@ Public Class Transportadora
                 iEstado = 422
                 Return New With {.error = "validation_error", .message = New With {.recipient_country = {"The recipient country '" & sPais & "' is not an ISO 3166 country code."}}}
             End If
+            Dim dPeso As Double
+            If Not Double.TryParse(corpo.Value(Of String)("weight"), NumberStyles.Float, CultureInfo.InvariantCulture, dPeso) Then
+                iEstado = 422
+                Return New With {.error = "validation_error", .message = New With {.weight = {"The weight must be a number."}}}
+            End If
             Dim sTracking As String = Guid.NewGuid().ToString("N").Substring(0, 16).ToUpper()
             Envios(sTracking) = corpo
             Return New With {.message = "Shipment stored", .tracking_code = sTracking}
