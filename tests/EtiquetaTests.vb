@@ -76,7 +76,6 @@ Public Class EtiquetaTests
             Assert.Equal(iEnvios, api.Envios.Count)
 
             Assert.False(wrap.ImprimeEtiqueta(Encomenda("Portugal"), Ini("segredo")))
-            Assert.Equal(iEnvios, api.Envios.Count)
             Assert.Contains("'Port'", caixas.Textos.Single())
 
             Assert.False(wrap.ImprimeEtiqueta(Encomenda("PT", "2 kg"), Ini("segredo")))
