@@ -111,14 +111,13 @@ Public Class enovo
 
 #End Region
     ''' <summary>
-    ''' The parameter is matched against the UserId column. It shadows the sUser field, so the login
-    ''' name read by LerInfo is untouched.
+    ''' The order code is matched against the UserId column.
     ''' </summary>
-    Public Function Etiqueta_Obter(ByVal sUser As String) As Boolean
+    Public Function Etiqueta_Obter(ByVal sCodigo As String) As Boolean
         ' Must run first: LerDoc needs the connection string and Token_Request needs the
         ' credentials this fills in.
         LerInfo()
-        If LerDoc(sUser) Then
+        If LerDoc(sCodigo) Then
 
             'Obtem token
 
