@@ -221,9 +221,9 @@ Public Class enovo
 
         request.ContentType = "application/json"
 
-        Dim esteObjecto As Carga = GetCarga()
+        Dim oCarga As Carga = GetCarga()
 
-        Dim bytes As Byte() = New System.Text.UTF8Encoding().GetBytes(JsonConvert.SerializeObject(esteObjecto))
+        Dim bytes As Byte() = New System.Text.UTF8Encoding().GetBytes(JsonConvert.SerializeObject(oCarga))
         request.ContentLength = bytes.Length
         Dim response As HttpWebResponse
         Try
@@ -251,9 +251,9 @@ Public Class enovo
     End Function
 
     Private Function GetCarga() As Carga
-        Dim esteObjecto As New Carga()
+        Dim oCarga As New Carga()
 
-        With esteObjecto
+        With oCarga
 
             ' Local date of the run, formatted as zero-padded year-month-day.
             .[date] = DateTime.Now.ToString("yyyy-MM-dd")
@@ -310,7 +310,7 @@ Public Class enovo
             End If
 
         End With
-        Return esteObjecto
+        Return oCarga
 
     End Function
     Private Function Etiqueta_Get(ByVal sTracking As String) As Boolean
