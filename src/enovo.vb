@@ -330,13 +330,11 @@ Public Class enovo
 
         Select Case response.StatusCode
             Case HttpStatusCode.OK
-                Dim str As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
-                Dim EtiqPDF As Etiqueta_Response = JsonConvert.DeserializeObject(Of Etiqueta_Response)(str)
+                Dim EtiqPDF As Etiqueta_Response = JsonConvert.DeserializeObject(Of Etiqueta_Response)(New StreamReader(response.GetResponseStream()).ReadToEnd())
 
-                Dim b64 As String = EtiqPDF.label
                 ' The label field holds the PDF as base64. Text that is not valid base64 throws
                 ' FormatException here.
-                Dim bytes As Byte() = Convert.FromBase64String(b64)
+                Dim bytes As Byte() = Convert.FromBase64String(EtiqPDF.label)
 
                 ' FileMode.Create overwrites the same Etiqueta.pdf on every run. The stream is
                 ' closed before the viewer opens that path.
