@@ -241,8 +241,8 @@ Public Class enovo
             Case HttpStatusCode.OK
                 Return JsonConvert.DeserializeObject(Of Carga_Resposta)(New StreamReader(response.GetResponseStream()).ReadToEnd())
             Case Else
-                Dim lerTexto As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
-                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(lerTexto, oLerErro)
+                Dim sResposta As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
+                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(sResposta, oLerErro)
                 ' Only a refused recipient country is shown; any other refusal just prints no label.
                 If erro?.message?.recipient_country IsNot Nothing Then MsgBox(erro.message.recipient_country(0), MsgBoxStyle.Critical)
                 ' A reply with no tracking_code, so Etiqueta_Obter skips the label.
@@ -351,8 +351,8 @@ Public Class enovo
                 visu.ShowDialog()
                 Return True
             Case Else
-                Dim lerTexto As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
-                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(lerTexto, oLerErro)
+                Dim sResposta As String = New StreamReader(response.GetResponseStream()).ReadToEnd()
+                Dim erro As Error_Response = JsonConvert.DeserializeObject(Of Error_Response)(sResposta, oLerErro)
                 Return False
         End Select
     End Function
