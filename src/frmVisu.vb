@@ -33,7 +33,7 @@ Public Class frmVisu
 
             MsgBox("Pode fechar")
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
     End Sub
 
